@@ -24,7 +24,7 @@ Namespace slCommun
 
     Public Module CV
         Public Function CMoney(ByVal value As Double) As Decimal
-            Return Math.Round(CDec(value), 2)
+            Return Decimal.Parse(value.ToString("F2", Globalization.CultureInfo.InvariantCulture), Globalization.CultureInfo.InvariantCulture)
         End Function
     End Module
 
@@ -105,12 +105,12 @@ Namespace slCommun
     Public Class ucDateRange
         Inherits UserControl
 
-        Private ReadOnly _title As New Label With {.Dock = DockStyle.Top, .Height = 18}
-        Private ReadOnly _start As New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Dock = DockStyle.Top}
-        Private ReadOnly _end As New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Dock = DockStyle.Top}
+        Private ReadOnly _title As New Label With {.Dock = DockStyle.Bottom, .Height = 18}
+        Private ReadOnly _start As New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Dock = DockStyle.Bottom}
+        Private ReadOnly _end As New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Dock = DockStyle.Bottom}
 
         Public Sub New()
-            Controls.AddRange({_end, _start, _title})
+            Controls.AddRange({_title, _start, _end})
         End Sub
 
         Public Property TitleText As String
