@@ -26,7 +26,7 @@ Public Class ExportTests
                     pickers(1).Value = #11/30/2026#
                     f.DialogResult = If(cancel, DialogResult.Cancel, DialogResult.OK)
                 Else
-                    report = SampleFixture.Find(Of RichTextBox)(f).Single().Text
+                    report = String.Join(vbLf, SampleFixture.Find(Of ListView)(f).Single().Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
                     f.Close()
                 End If
             End Sub)

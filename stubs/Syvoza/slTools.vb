@@ -46,12 +46,10 @@ Namespace slTools
             [Error]
         End Enum
 
-        Private ReadOnly _box As New RichTextBox With {.Dock = DockStyle.Fill, .ReadOnly = True}
+        Private ReadOnly _lines As New List(Of KeyValuePair(Of String, MessageLevel))
 
         Public Sub AddLine(ByVal text As String, ByVal level As MessageLevel)
-            _box.SelectionStart = _box.TextLength
-            _box.SelectionColor = If(level = MessageLevel.Error, Color.Red, If(level = MessageLevel.Notice, Color.DarkOrange, Color.Black))
-            _box.AppendText(text & vbLf)
+            _lines.Add(New KeyValuePair(Of String, MessageLevel)(text, level))
         End Sub
 
         Public Sub AddLineFormat(ByVal level As MessageLevel, ByVal format As String, ByVal ParamArray args() As Object)
@@ -64,9 +62,14 @@ Namespace slTools
 
         Public Overloads Function ShowDialog(ByVal title As String, ByVal subtitle As String) As DialogResult
             Text = title
-            ClientSize = New Size(640, 400)
+            ClientSize = New Size(800, 400)
             Dim ok As New Button With {.Text = "OK", .Dock = DockStyle.Bottom, .DialogResult = DialogResult.OK}
-            Controls.AddRange({_box, ok, New Label With {.Text = subtitle, .Dock = DockStyle.Top, .Font = New Font(Font, FontStyle.Bold)}})
+            Dim list As New ListView With {.Dock = DockStyle.Fill, .View = View.Details, .HeaderStyle = ColumnHeaderStyle.None}
+            For Each line In _lines
+                list.Items.Add(line.Key).ForeColor = If(line.Value = MessageLevel.Error, Color.Red, If(line.Value = MessageLevel.Notice, Color.DarkOrange, Color.Black))
+            Next
+            list.Columns.Add("", -1)
+            Controls.AddRange({list, ok, New Label With {.Text = subtitle, .Dock = DockStyle.Top, .Font = New Font(Font, FontStyle.Bold)}})
             AcceptButton = ok
             Return ShowDialog()
         End Function
