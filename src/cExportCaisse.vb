@@ -193,12 +193,13 @@ Friend Class cExportCaisse
                     dirFile = String.Format("{0}\vente_{1}_{2:yyyyMMdd}_{3:yyyyMMdd}.tra", _exportDir, _msgMag, beginDate, endDate)
 
                     System.IO.File.Copy(_fileVente, dirFile, True)
-                    ' The shop prefix is padded to 44 characters so the fixed-width fields after
-                    ' it line up in the same columns.
-                    Dim entete As String = (String.Concat(" *** JAL851", _magasin.nomMag).PadRight(44) & "OD 851SIM                    -                                                                                                                                                                                                                                                                                                                                                                                                                  St Maximin       --                 --X" & vbCrLf)
-                    System.IO.File.AppendAllText(dirFile, entete)
+                    ' The shop prefix is padded or cut to 44 characters so the fixed-width fields
+                    ' after it line up in the same columns.
+                    Dim entete As String = (String.Concat(" *** JAL851", _magasin.nomMag).PadRight(44).Substring(0, 44) & "OD 851SIM                    -                                                                                                                                                                                                                                                                                                                                                                                                                  St Maximin       --                 --X" & vbCrLf)
+                    System.IO.File.AppendAllText(dirFile, entete, Encoding.Default)
                     System.IO.File.AppendAllText(dirFile, fh.WriteString(VTElines), Encoding.Default)
                     _mess.AddLineFormat("Le fichier {0} a été exporté.", dirFile)
+                    _bRet = True
                 Else
                     _mess.AddLine("Aucune information à exporter", slTools.frmExtendedMessage.MessageLevel.Info)
                 End If

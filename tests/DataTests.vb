@@ -52,7 +52,7 @@ Public Class DataTests
                     SampleFixture.Find(Of CheckBox)(f).Single().Checked = True
                     SampleFixture.Find(Of Button)(f).Single(Function(b) b.Text = "OK").PerformClick()
                 End Sub)
-            Assert.Equal({"Boutique Centre", "Boutique Gare", "Depot Nord"}, shops)
+            Assert.Equal({"Boutique Centre Étoile", "Boutique Gare", "Depot Nord"}, shops)
             Assert.Equal(#11/1/2026#, dlg.StartDate)
             Assert.Equal(#11/30/2026#, dlg.EndDate)
             Assert.True(dlg.IncludeExported)

@@ -57,7 +57,7 @@ Public Class ExportTests
 
         Assert.Contains("Exportation Boutique Centre", report)
         Assert.Contains("Caisse du 02/11/2026 exportée", report)
-        Assert.Contains("La caisse du 04/11/2026 pour le magasin Boutique Centre n'est pas cloturée", report)
+        Assert.Contains("La caisse du 04/11/2026 pour le magasin Boutique Centre Étoile n'est pas cloturée", report)
         Assert.Contains("head_vms_Boutique Gare.tra pas été trouvé", report)
         Assert.Contains("magasin Depot Nord n'a pas été renseigné", report)
         Assert.Contains("vms_CENTRE_20261101_20261130.tra a été exporté.", report)
@@ -80,9 +80,10 @@ Public Class ExportTests
 
         ' Cards (VISA at 0 left out), cash (3 lines), cheque, credit notes received and issued,
         ' expenses (2 lines) and the closing CA line for the first till.
-        Dim vente = File.ReadAllLines(VenteFile)
+        ' The file is in the ANSI code page (Latin-1 in the tests), the journal header included.
+        Dim vente = File.ReadAllLines(VenteFile, Text.Encoding.Default)
         Assert.Equal(File.ReadAllLines(Path.Combine(SampleFixture.Folder, "head_vente_CENTRE.tra"))(0), vente(0))
-        Assert.StartsWith(" *** JAL851Boutique Centre", vente(1))
+        Assert.StartsWith(" *** JAL851Boutique Centre Étoile           OD 851SIM", vente(1))
         Dim till1 = vente.Skip(2).Take(12).Select(Function(l) Tuple.Create(l.Substring(13, 6), l.Substring(83, 20).Trim(), l(129), l.Substring(130, 20).Trim())).ToList()
         Assert.Equal({Tuple.Create("511500", "CB CENTRE", "D"c, "600,00"), Tuple.Create("511600", "AMEX CENTRE", "D"c, "130,00"),
                       Tuple.Create("530000", "Especes CENTRE", "D"c, "300,00"), Tuple.Create("530000", "VT1-CENTRE", "D"c, "300,00"),

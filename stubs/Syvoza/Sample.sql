@@ -1,6 +1,6 @@
 -- Sample data of the host program stand-in (see README), for November 2026: CENTRE is exported
 -- (two closed tills, one not closed), Gare has no header templates, Nord no auxiliary account.
-INSERT INTO FournMag VALUES (1, 'Boutique Centre', '411CENTRE', 'CENTRE'), (2, 'Boutique Gare', '411GARE', NULL),
+INSERT INTO FournMag VALUES (1, 'Boutique Centre Étoile', '411CENTRE', 'CENTRE'), (2, 'Boutique Gare', '411GARE', NULL),
     (3, 'Depot Nord', NULL, 'NORD');
 INSERT INTO Caisse VALUES (1, '2026-11-02 00:00:00', 1), (2, '2026-11-03 00:00:00', 1), (3, '2026-11-04 00:00:00', 1),
     (4, '2026-11-02 00:00:00', 2), (5, '2026-11-02 00:00:00', 3), (6, '2026-12-01 00:00:00', 1);
