@@ -1,4 +1,3 @@
-Imports Mono.Data.Sqlite
 Imports Xunit
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -16,11 +15,7 @@ Public Class SampleFixture
     Public Sub New()
         Dim here = AppDomain.CurrentDomain.BaseDirectory
         File.Delete(Path.Combine(Folder, "Detail.sdf"))
-        Using cn As New SqliteConnection("Data Source=" & Path.Combine(Folder, "Detail.sdf")), cmd = cn.CreateCommand()
-            cn.Open()
-            cmd.CommandText = String.Concat({"Detail.sql", "Host.sql", "Sample.sql"}.Select(Function(f) File.ReadAllText(Path.Combine(here, f))))
-            cmd.ExecuteNonQuery()
-        End Using
+        Syvoza.Host.CreateSample(here, Path.Combine(Folder, "Detail.sdf"))
         For Each t In Templates
             File.Copy(Path.Combine(here, t), Path.Combine(Folder, t), True)
         Next

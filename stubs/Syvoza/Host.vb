@@ -13,14 +13,7 @@ Public Class Host
     <STAThread>
     Public Shared Sub Main()
         Dim db = Path.Combine(Application.StartupPath, "Detail.sdf")
-        If Not File.Exists(db) Then
-            ' The sample database: the extension's schema, the stand-in tables, the sample rows.
-            Using cn As New SqliteConnection("Data Source=" & db), cmd = cn.CreateCommand()
-                cn.Open()
-                cmd.CommandText = String.Concat({"Detail.sql", "Host.sql", "Sample.sql"}.Select(Function(f) File.ReadAllText(Path.Combine(Application.StartupPath, f))))
-                cmd.ExecuteNonQuery()
-            End Using
-        End If
+        If Not File.Exists(db) Then CreateSample(Application.StartupPath, db)
         Directory.CreateDirectory(Path.Combine(Application.StartupPath, "Compta"))
 
         ' Loaded from its bytes, so that UpdateExtModule can replace the file.
@@ -49,6 +42,15 @@ Public Class Host
     End Sub
 
     ''' <summary>Runs the extension's public shared method that the button names, else the program's own.</summary>
+    ''' <summary>The sample database: the extension's schema, the stand-in tables, the sample rows.</summary>
+    Public Shared Sub CreateSample(ByVal scripts As String, ByVal db As String)
+        Using cn As New SqliteConnection("Data Source=" & db), cmd = cn.CreateCommand()
+            cn.Open()
+            cmd.CommandText = String.Concat({"Detail.sql", "Host.sql", "Sample.sql"}.Select(Function(f) File.ReadAllText(Path.Combine(scripts, f))))
+            cmd.ExecuteNonQuery()
+        End Using
+    End Sub
+
     Private Shared Sub RunButton(ByVal sender As Object, ByVal e As EventArgs)
         Dim name = CStr(DirectCast(sender, Control).Tag)
         Dim method = If(_frmDetail.GetMethod(name, BindingFlags.Public Or BindingFlags.Static), GetType(Host).GetMethod(name))
