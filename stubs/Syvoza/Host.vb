@@ -41,7 +41,6 @@ Public Class Host
         Application.Run(main)
     End Sub
 
-    ''' <summary>Runs the extension's public shared method that the button names, else the program's own.</summary>
     ''' <summary>The sample database: the extension's schema, the stand-in tables, the sample rows.</summary>
     Public Shared Sub CreateSample(ByVal scripts As String, ByVal db As String)
         Using cn As New SqliteConnection("Data Source=" & db), cmd = cn.CreateCommand()
@@ -51,6 +50,7 @@ Public Class Host
         End Using
     End Sub
 
+    ''' <summary>Runs the extension's public shared method that the button names, else the program's own.</summary>
     Private Shared Sub RunButton(ByVal sender As Object, ByVal e As EventArgs)
         Dim name = CStr(DirectCast(sender, Control).Tag)
         Dim method = If(_frmDetail.GetMethod(name, BindingFlags.Public Or BindingFlags.Static), GetType(Host).GetMethod(name))
