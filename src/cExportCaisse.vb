@@ -19,17 +19,17 @@ Friend Class cExportCaisse
 
         Using _db As New dcCaisseDataContext(slConnect.defs.gDBConfigMgr.cxString)
             Dim _compta As New slCommun.COptCompta
-            Dim _mags = From c In _db.Caisses _
+            Dim _caisses = From c In _db.Caisses _
                 Where c.date >= beginDate And c.date <= endDate _
                 Select idCaisse = c.id, dateCaisse = c.date, idM = c.idMag _
                 Order By idM, dateCaisse
 
-            Dim _idMags = _mags.Select(Function(m) m.idM).Distinct
+            Dim _idMags = _caisses.Select(Function(c) c.idM).Distinct
 
             ' Only shops with at least one till in the date range are exported.
             Dim _magasins = From m In _db.FournMags Where (_idMags.Contains(m.id)) Select idMag = m.id, nomMag = m.raison_sociale, compteAux = m.compteAuxiliaire, lblMag = m.libelleCompta
 
-            Dim _msgMag As String
+            Dim _libelleMag As String
             For Each _magasin In _magasins
                 _mess.AddLine(String.Format("Exportation {0}", _magasin.nomMag), slTools.frmExtendedMessage.MessageLevel.Info)
 
@@ -42,9 +42,9 @@ Friend Class cExportCaisse
 
                 ' This label is used in file names and entry labels, and falls back to the shop
                 ' name when no accounting label is set.
-                _msgMag = If(String.IsNullOrEmpty(_magasin.lblMag), _magasin.nomMag, _magasin.lblMag)
+                _libelleMag = If(String.IsNullOrEmpty(_magasin.lblMag), _magasin.nomMag, _magasin.lblMag)
 
-                Dim _file = String.Format("{0}\head_vms_{1}.tra", Application.StartupPath, _msgMag)
+                Dim _file = String.Format("{0}\head_vms_{1}.tra", Application.StartupPath, _libelleMag)
 
                 ' Both header templates must exist next to the executable, otherwise the shop is
                 ' not exported.
@@ -53,7 +53,7 @@ Friend Class cExportCaisse
                     Continue For
                 End If
 
-                Dim _fileVente = String.Format("{0}\head_vente_{1}.tra", Application.StartupPath, _msgMag)
+                Dim _fileVente = String.Format("{0}\head_vente_{1}.tra", Application.StartupPath, _libelleMag)
 
                 If Not System.IO.File.Exists(_fileVente) Then
                     _mess.AddLineFormat(slTools.frmExtendedMessage.MessageLevel.Error, "Le fichier d'en-tête ventes {0} pas été trouvé. Export non effectué", _fileVente)
@@ -73,7 +73,7 @@ Friend Class cExportCaisse
                 Dim VMSlines As New List(Of FormatEcriture)
                 Dim VTElines As New List(Of FormatEcriture)
 
-                For Each _caisse In From x In _mags Where x.idM = _magasin.idMag
+                For Each _caisse In From x In _caisses Where x.idM = _magasin.idMag
                     Dim infoCaisse As slCaisse.cCaisseInfo = New slCaisse.cCaisseInfo(_caisse.idCaisse)
                     infoCaisse.ProcessFullData()
 
@@ -113,7 +113,7 @@ Friend Class cExportCaisse
                         Tva = infoCaisse.TVA
                     End If
 
-                    Dim refInterne As String = String.Format("{0}-{1}", codeVteDed, _msgMag)
+                    Dim refInterne As String = String.Format("{0}-{1}", codeVteDed, _libelleMag)
 
                     ' Each closed till gives four VMS lines: the TTC total as debit, then HT, HT
                     ' on the shop's auxiliary account, and VAT as credits.
@@ -129,7 +129,7 @@ Friend Class cExportCaisse
                     For Each tCB In infoCaisse.hashCB.Keys
                         If infoCaisse.hashCB(tCB) <> 0 Then
                             totalTTC += infoCaisse.hashCB(tCB)
-                            VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, _compta.GetNumCompte(_magasin.idMag, tCB), "", "", String.Format("{0} {1}", tCB, _msgMag), "CTB", infoCaisse.hashCB(tCB)))
+                            VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, _compta.GetNumCompte(_magasin.idMag, tCB), "", "", String.Format("{0} {1}", tCB, _libelleMag), "CTB", infoCaisse.hashCB(tCB)))
                         End If
                     Next
 
@@ -138,7 +138,7 @@ Friend Class cExportCaisse
                     If espttc <> 0 Then
                         totalTTC += espttc
 
-                        VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, compteEsp, "", "", String.Format("Especes {0}", _msgMag), "ESP", espttc))
+                        VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, compteEsp, "", "", String.Format("Especes {0}", _libelleMag), "ESP", espttc))
                         VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, compteEsp, "", "", refInterne, "ESP", espttc))
                         VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, compteEsp, " ", "", refInterne, "ESP", espttc))
                     End If
@@ -146,19 +146,19 @@ Friend Class cExportCaisse
                     If infoCaisse.chq <> 0 Then
                         totalTTC += infoCaisse.chq
 
-                        VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, compteCh, "", "", String.Format("Cheque {0}", _msgMag), "CHQ", infoCaisse.chq))
+                        VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, compteCh, "", "", String.Format("Cheque {0}", _libelleMag), "CHQ", infoCaisse.chq))
                     End If
 
                     If tAvR <> 0 Then
                         totalTTC += tAvR
 
-                        VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, compteAv, "", "", String.Format("Avoir Reçu {0}", _msgMag), "AVR", tAvR))
+                        VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, compteAv, "", "", String.Format("Avoir Reçu {0}", _libelleMag), "AVR", tAvR))
                     End If
 
                     If tAvE <> 0 Then
                         totalTTC -= tAvE
 
-                        VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, compteAv, "X", "", String.Format("Avoir Emis {0}", _msgMag), "AVR", tAvE))
+                        VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, compteAv, "X", "", String.Format("Avoir Emis {0}", _libelleMag), "AVR", tAvE))
                     End If
 
                     ' Expenses are entered as a cash credit against an expense debit and leave
@@ -166,7 +166,7 @@ Friend Class cExportCaisse
                     If infoCaisse.depenses <> 0 Then
 
                         VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, compteEsp, " ", "", refInterne, "ESP", infoCaisse.depenses))
-                        VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, compteDep, "", "", String.Format("Depense {0}", _msgMag), "DEP", infoCaisse.depenses))
+                        VTElines.Add(CreateVenteLine(_caisse.dateCaisse, codeVteDed, compteDep, "", "", String.Format("Depense {0}", _libelleMag), "DEP", infoCaisse.depenses))
                     End If
 
                     ' This closing line balances the payment lines. totalTTC adds cards, cash,
@@ -182,7 +182,7 @@ Friend Class cExportCaisse
                 If VMSlines.Count > 0 Then
                     Dim fh As New FileHelperEngine(Of FormatEcriture)
 
-                    Dim dirFile = String.Format("{0}\vms_{1}_{2:yyyyMMdd}_{3:yyyyMMdd}.tra", _exportDir, _msgMag, beginDate, endDate)
+                    Dim dirFile = String.Format("{0}\vms_{1}_{2:yyyyMMdd}_{3:yyyyMMdd}.tra", _exportDir, _libelleMag, beginDate, endDate)
 
                     ' The copy overwrites any earlier export with the header template, so it must
                     ' come before the journal header and lines are appended.
@@ -190,7 +190,7 @@ Friend Class cExportCaisse
                     System.IO.File.AppendAllText(dirFile, "***JALVMS  Ventes Magasins                  VTEVMS SIM                 -                                                                                                                                                                                                                                                                                                                                                                                                                  Ventes Magasins  --                 -XX" & vbCrLf)
                     System.IO.File.AppendAllText(dirFile, fh.WriteString(VMSlines), Encoding.Default)
                     _mess.AddLineFormat("Le fichier {0} a été exporté.", dirFile)
-                    dirFile = String.Format("{0}\vente_{1}_{2:yyyyMMdd}_{3:yyyyMMdd}.tra", _exportDir, _msgMag, beginDate, endDate)
+                    dirFile = String.Format("{0}\vente_{1}_{2:yyyyMMdd}_{3:yyyyMMdd}.tra", _exportDir, _libelleMag, beginDate, endDate)
 
                     System.IO.File.Copy(_fileVente, dirFile, True)
                     ' The shop prefix is padded or cut to 44 characters so the fixed-width fields
